@@ -1,0 +1,2 @@
+Public Class clsBarI25
+End Class
