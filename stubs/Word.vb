@@ -147,11 +147,12 @@ Namespace Microsoft.Office.Interop.Word
         ' The picture is read in at once, as Word does when it saves it with the document.
         Public Function AddPicture(FileName As String, Optional LinkToFile As Object = False, Optional SaveWithDocument As Object = True) As InlineShape
             Using picture As New Bitmap(FileName)
-                Add(New InlineShape With {
+                Dim shape As New InlineShape With {
                     .Width = picture.Width * 72 / picture.HorizontalResolution,
-                    .Height = picture.Height * 72 / picture.VerticalResolution})
+                    .Height = picture.Height * 72 / picture.VerticalResolution}
+                Add(shape)
+                Return shape
             End Using
-            Return Item(Count - 1)
         End Function
     End Class
 
