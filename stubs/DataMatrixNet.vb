@@ -14,22 +14,23 @@ Namespace MW6.SDK.DataMatrix
         Private ImageWidth As Integer
         Private ImageHeight As Integer
 
-        Public Property Data As String = ""
+        Private Symbol As BitMatrix
 
-        Private Function Symbol() As BitMatrix
-            Return New DataMatrixWriter().encode(Data, BarcodeFormat.DATA_MATRIX, 0, 0)
-        End Function
+        ' The text to encode; the symbol is encoded once, when it is set.
+        Public WriteOnly Property Data As String
+            Set(value As String)
+                Symbol = New DataMatrixWriter().encode(value, BarcodeFormat.DATA_MATRIX, 0, 0)
+            End Set
+        End Property
 
         Public Sub GetActualRC(ByRef Rows As Integer, ByRef Columns As Integer)
-            Dim matrix As BitMatrix = Symbol()
-            Rows = matrix.Height
-            Columns = matrix.Width
+            Rows = Symbol.Height
+            Columns = Symbol.Width
         End Sub
 
         Public Sub GetActualSize(ByVal Pixels As Boolean, ByVal Device As Object, ByRef Width As Integer, ByRef Height As Integer)
-            Dim matrix As BitMatrix = Symbol()
-            Width = matrix.Width * ModuleSize
-            Height = matrix.Height * ModuleSize
+            Width = Symbol.Width * ModuleSize
+            Height = Symbol.Height * ModuleSize
         End Sub
 
         Public Sub SetSize(ByVal Width As Integer, ByVal Height As Integer)
@@ -38,14 +39,13 @@ Namespace MW6.SDK.DataMatrix
         End Sub
 
         Public Sub SaveAsMemory(ByVal Stream As Stream, ByVal Format As ImageFormat)
-            Dim matrix As BitMatrix = Symbol()
-            Dim cellWidth As Single = ImageWidth / matrix.Width
-            Dim cellHeight As Single = ImageHeight / matrix.Height
+            Dim cellWidth As Single = ImageWidth / Symbol.Width
+            Dim cellHeight As Single = ImageHeight / Symbol.Height
             Using picture As New Bitmap(ImageWidth, ImageHeight), g As Graphics = Graphics.FromImage(picture)
                 g.Clear(Color.White)
-                For y As Integer = 0 To matrix.Height - 1
-                    For x As Integer = 0 To matrix.Width - 1
-                        If matrix(x, y) Then g.FillRectangle(Brushes.Black, x * cellWidth, y * cellHeight, cellWidth, cellHeight)
+                For y As Integer = 0 To Symbol.Height - 1
+                    For x As Integer = 0 To Symbol.Width - 1
+                        If Symbol(x, y) Then g.FillRectangle(Brushes.Black, x * cellWidth, y * cellHeight, cellWidth, cellHeight)
                     Next
                 Next
                 picture.Save(Stream, Format)
