@@ -278,7 +278,10 @@ Partial Public Class vbarcodes
         Dim Barcode_Bitmap As Bitmap = Datamatrix_Generator_1(ImageHeight, ImageWidth)
 
         ' bmpTemp serves only as the Graphics surface for measuring the label.
-        Dim sizeFont As SizeF = System.Drawing.Graphics.FromImage(bmpTemp).MeasureString(BarcodeBeschriftung, drFont)
+        Dim graficTemp As Graphics = System.Drawing.Graphics.FromImage(bmpTemp)
+        Dim sizeFont As SizeF = graficTemp.MeasureString(BarcodeBeschriftung, drFont)
+        graficTemp.Dispose()
+        bmpTemp.Dispose()
 
 
         Select Case BarcodeFormatn
@@ -341,6 +344,7 @@ Partial Public Class vbarcodes
                 ' one text height above the image bottom because ObjPointMinus stays 0.
                 Dim point1 As PointF = New PointF(ImageWidth - Barcode_Bitmap.Width - 10, ImageHeight - sizeFont.Height - ObjPointMinus)
                 grafic.DrawString(BarcodeBeschriftung, drFont, ImageBeschriftung, point1, sf)
+                sf.Dispose()
 
                 grafic.DrawImage(Barcode_Bitmap, New Point(ImageWidth - Barcode_Bitmap.Width, 0))
 
@@ -367,6 +371,7 @@ Partial Public Class vbarcodes
                 grafic.FillRectangle(_BgColor, 0, 0, ImageWidth, ImageHeight)
                 Dim point1 As PointF = New PointF(ImageWidth - Barcode_Bitmap.Width - 10, ImageHeight - sizeFont.Height - ObjPointMinus)
                 grafic.DrawString(BarcodeBeschriftung, drFont, ImageBeschriftung, point1, sf)
+                sf.Dispose()
 
                 grafic.DrawImage(Barcode_Bitmap, New Point(ImageWidth - Barcode_Bitmap.Width, 0))
                 myImage.RotateFlip(RotateFlipType.Rotate90FlipNone)
@@ -381,9 +386,15 @@ Partial Public Class vbarcodes
 
         End Select
 
+        grafic.Dispose()
+        ImageBeschriftung.Dispose()
+        _BgColor.Dispose()
+        drFont.Dispose()
+        Barcode_Bitmap.Dispose()
         Barcode_Bitmap = Nothing
 
         myImage.Save(TempFolder & "a_" & docdata.Dokumentid & ".png", System.Drawing.Imaging.ImageFormat.Png)
+        myImage.Dispose()
         myImage = Nothing
 
 
@@ -427,7 +438,9 @@ Partial Public Class vbarcodes
             size = 57
         End Try
 
+        Dim fromStream As Image = b
         b = AutoSizeImage(b, size, size, True)
+        fromStream.Dispose()
 
         width = b.Width
         Height = b.Height
