@@ -68,7 +68,7 @@ Partial Public Class vbarcodes
 
     End Function
     Public Shared Function ScaleImage(image As Image, height As Integer) As Image
-        Dim ratio = CDbl(height) / CDbl(image.Height)
+        Dim ratio = height / image.Height
         Dim newWidth = CInt(image.Width * ratio)
         Dim newHeight = CInt(image.Height * ratio)
         Dim newImage = New Bitmap(newWidth, newHeight)
