@@ -327,8 +327,8 @@ Partial Public Class vbarcodes
         Dim grafic As Graphics = Graphics.FromImage(myImage)
 
 
-        Dim ImageBeschriftung As SolidBrush = New SolidBrush(barcodeColor)
-        Dim _BgColor As SolidBrush = New SolidBrush(BgColor)
+        Dim BeschriftungBrush As SolidBrush = New SolidBrush(barcodeColor)
+        Dim BgBrush As SolidBrush = New SolidBrush(BgColor)
 
 
         Select Case BarcodeFormatn
@@ -339,24 +339,24 @@ Partial Public Class vbarcodes
                     .LineAlignment = StringAlignment.Near
                     }
 
-                grafic.FillRectangle(_BgColor, 0, 0, ImageWidth, ImageHeight)
+                grafic.FillRectangle(BgBrush, 0, 0, ImageWidth, ImageHeight)
                 ' The label is right-aligned, so it ends 10 px left of the symbol. Its top sits
                 ' one text height above the image bottom because ObjPointMinus stays 0.
                 Dim point1 As PointF = New PointF(ImageWidth - Barcode_Bitmap.Width - 10, ImageHeight - sizeFont.Height - ObjPointMinus)
-                grafic.DrawString(BarcodeBeschriftung, drFont, ImageBeschriftung, point1, sf)
+                grafic.DrawString(BarcodeBeschriftung, drFont, BeschriftungBrush, point1, sf)
                 sf.Dispose()
 
                 grafic.DrawImage(Barcode_Bitmap, New Point(ImageWidth - Barcode_Bitmap.Width, 0))
 
             Case 1
-                grafic.FillRectangle(_BgColor, 0, 0, ImageWidth, ImageHeight)
+                grafic.FillRectangle(BgBrush, 0, 0, ImageWidth, ImageHeight)
                 Dim point1 As PointF = New PointF(Barcode_Bitmap.Width + 10, ImageHeight - sizeFont.Height - ObjPointMinus)
-                grafic.DrawString(BarcodeBeschriftung, drFont, ImageBeschriftung, point1)
+                grafic.DrawString(BarcodeBeschriftung, drFont, BeschriftungBrush, point1)
                 grafic.DrawImage(Barcode_Bitmap, New Point(0, 0))
             Case 2
-                grafic.FillRectangle(_BgColor, 0, 0, ImageWidth, ImageHeight)
+                grafic.FillRectangle(BgBrush, 0, 0, ImageWidth, ImageHeight)
                 Dim point1 As PointF = New PointF(Barcode_Bitmap.Width + 10, ImageHeight - sizeFont.Height - ObjPointMinus)
-                grafic.DrawString(BarcodeBeschriftung, drFont, ImageBeschriftung, point1)
+                grafic.DrawString(BarcodeBeschriftung, drFont, BeschriftungBrush, point1)
                 grafic.DrawImage(Barcode_Bitmap, New Point(0, 0))
                 ' The image is rotated 90° clockwise after drawing, so the saved PNG has width and
                 ' height swapped.
@@ -368,9 +368,9 @@ Partial Public Class vbarcodes
                     .LineAlignment = StringAlignment.Near
                     }
 
-                grafic.FillRectangle(_BgColor, 0, 0, ImageWidth, ImageHeight)
+                grafic.FillRectangle(BgBrush, 0, 0, ImageWidth, ImageHeight)
                 Dim point1 As PointF = New PointF(ImageWidth - Barcode_Bitmap.Width - 10, ImageHeight - sizeFont.Height - ObjPointMinus)
-                grafic.DrawString(BarcodeBeschriftung, drFont, ImageBeschriftung, point1, sf)
+                grafic.DrawString(BarcodeBeschriftung, drFont, BeschriftungBrush, point1, sf)
                 sf.Dispose()
 
                 grafic.DrawImage(Barcode_Bitmap, New Point(ImageWidth - Barcode_Bitmap.Width, 0))
@@ -387,8 +387,8 @@ Partial Public Class vbarcodes
         End Select
 
         grafic.Dispose()
-        ImageBeschriftung.Dispose()
-        _BgColor.Dispose()
+        BeschriftungBrush.Dispose()
+        BgBrush.Dispose()
         drFont.Dispose()
         Barcode_Bitmap.Dispose()
         Barcode_Bitmap = Nothing
